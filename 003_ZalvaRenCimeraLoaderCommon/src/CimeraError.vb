@@ -9,6 +9,25 @@ Public Class CimeraError
     Private mzCreatedDateTime As Date
     Private mintCreatedMilliseconds As Integer
     Private mstrCreatedOnMachine As String
+    ' RC values, as in the severity table of CimeraLoaderUiError.
+    Public Enum SeverityLevel
+        Critical = 20
+        Serious = 16
+        Major = 12
+        [Error] = 8
+        Warning = 4
+        Note = 1
+    End Enum
+
+    Public Enum PriorityEnum
+        cpNow = SeverityLevel.Critical
+        cpSoon = SeverityLevel.Major
+    End Enum
+
+    Public Enum ErrorSeverityEnum
+        csError = SeverityLevel.Error
+    End Enum
+
     Protected Sub New()
     End Sub
 
