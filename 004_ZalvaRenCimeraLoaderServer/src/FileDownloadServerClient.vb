@@ -39,6 +39,7 @@ Public Class FileDownloadServerClient
 
             binding.TransferMode = TransferMode.StreamedResponse
             binding.MaxReceivedMessageSize = 2147483647
+            binding.ReaderQuotas.MaxStringContentLength = 2147483647
 
             ''configure the binding without web.config file
             binding.SendTimeout = TimeSpan.FromMinutes(5)
