@@ -33,6 +33,7 @@ Partial Class Form_ErrorDisplay
         Me.cmdHiddenCancelButton = New System.Windows.Forms.Button()
         Me.lblMsgHelp = New System.Windows.Forms.Label()
         Me.cmdShowFull = New Infragistics.Win.Misc.UltraButton()
+        Me.cmdCopyToFile = New Infragistics.Win.Misc.UltraButton()
         Me.pnlExtended = New System.Windows.Forms.Panel()
         Me.grpMsgInfo = New System.Windows.Forms.GroupBox()
         Me.txtReason = New Infragistics.Win.UltraWinEditors.UltraTextEditor()
@@ -88,6 +89,7 @@ Partial Class Form_ErrorDisplay
         Me.pnlButtons.Controls.Add(Me.cmdHiddenCancelButton)
         Me.pnlButtons.Controls.Add(Me.lblMsgHelp)
         Me.pnlButtons.Controls.Add(Me.cmdShowFull)
+        Me.pnlButtons.Controls.Add(Me.cmdCopyToFile)
         Me.pnlButtons.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.pnlButtons.Location = New System.Drawing.Point(4, 107)
         Me.pnlButtons.Name = "pnlButtons"
@@ -123,6 +125,15 @@ Partial Class Form_ErrorDisplay
         Me.cmdShowFull.Size = New System.Drawing.Size(72, 21)
         Me.cmdShowFull.TabIndex = 2
         Me.cmdShowFull.Text = "&More >>"
+        '
+        'cmdCopyToFile
+        '
+        Me.cmdCopyToFile.Location = New System.Drawing.Point(4, 5)
+        Me.cmdCopyToFile.Name = "cmdCopyToFile"
+        Me.cmdCopyToFile.Size = New System.Drawing.Size(36, 24)
+        Me.cmdCopyToFile.TabIndex = 1
+        Me.cmdCopyToFile.Text = "Copy"
+        Me.ToolTip1.SetToolTip(Me.cmdCopyToFile, "Copy the messages to a file")
         '
         'pnlExtended
         '
@@ -362,6 +373,7 @@ Partial Class Form_ErrorDisplay
     Friend WithEvents txtRC As Infragistics.Win.UltraWinEditors.UltraTextEditor
     Friend WithEvents cmdHiddenCancelButton As System.Windows.Forms.Button
     Friend WithEvents cmdShowFull As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents cmdCopyToFile As Infragistics.Win.Misc.UltraButton
     Friend WithEvents pnlTop As System.Windows.Forms.Panel
     Friend WithEvents pnlExtended As System.Windows.Forms.Panel
     Friend WithEvents grpMsgInfo As System.Windows.Forms.GroupBox

@@ -257,7 +257,7 @@ Public Class Form_ErrorDisplay
         End Try
     End Sub
 
-    Private Sub cmdCopyToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdCopyToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCopyToFile.Click
         Try
             Dim tmpFile As String = FileOperations.GetTempFileName("TempErrors", "Error", "txt")
 

@@ -3,6 +3,61 @@ Imports ZalvaRen.CimeraLoader.UI
 Friend Module Globals
 
     Public WithEvents gzSession As LoaderSession
+
+#Region "Main"
+    ''' <summary>
+    ''' Asks for a Loader Server until one connects, then fetches each file named on the command
+    ''' line into the current folder when it is missing there or its time differs from the
+    ''' server's.
+    ''' </summary>
+    Public Sub Main(ByVal rstrFileNames() As String)
+        gzSession = New LoaderSession
+        Dim lzErr As Common.ErrorInfo
+        Dim lstrUrl As String = ""
+        If My.Settings.LoaderServerUris.Count > 0 Then lstrUrl = My.Settings.LoaderServerUris(0)
+
+        Do
+            If Form_SelectServer.DisplayModal(lstrUrl) <> DialogResult.OK Then Return
+            lstrUrl = lstrUrl.Trim()
+            lzErr = New Common.ErrorInfo
+            Try
+                gzSession.Connect(lstrUrl, lzErr)
+            Catch ex As Exception
+                lzErr.AddError(Common.CimeraError.CLM001(ex))
+            End Try
+            If gzSession.IsConnected() Then Exit Do
+            Form_ErrorDisplay.Display(lzErr)
+        Loop
+
+        ' The new value is assigned before Save: a collection changed in place is not saved
+        ' while it is still the default.
+        Dim lzUris As New Specialized.StringCollection
+        lzUris.Add(lstrUrl)
+        For Each lstrUri As String In My.Settings.LoaderServerUris
+            If lstrUri <> lstrUrl Then lzUris.Add(lstrUri)
+        Next
+        My.Settings.LoaderServerUris = lzUris
+        My.Settings.Save()
+
+        For Each lstrFileName As String In rstrFileNames
+            Dim lstrServerRootPath As String = ""
+            Dim ldteLastUpdatedUtc As Date
+            If gzSession.GetServerFileInfo(lstrFileName, lstrServerRootPath, ldteLastUpdatedUtc, lzErr) = 0 Then
+                Dim lstrLocalPath As String = IO.Path.GetFullPath(lstrFileName)
+                ' File systems keep times to different precisions (Mono sets them to the
+                ' microsecond), so times less than a millisecond apart count as the same.
+                If Not IO.File.Exists(lstrLocalPath) OrElse
+                    Math.Abs((IO.File.GetLastWriteTimeUtc(lstrLocalPath) - ldteLastUpdatedUtc).Ticks) >= TimeSpan.TicksPerMillisecond Then
+                    If IO.File.Exists(lstrLocalPath) Then IO.File.Delete(lstrLocalPath)
+                    gzSession.DownloadFile(lstrFileName, IO.Path.Combine(lstrServerRootPath, lstrFileName), lstrLocalPath, lzErr)
+                End If
+            End If
+        Next
+
+        Form_ErrorDisplay.Display(lzErr)
+    End Sub
+#End Region
+
 #Region "Set Cursor Busy And Not Busy"
     Private mzForm_Progress As Form_Progress
     Private mzPreviousCursor As System.Windows.Forms.Cursor
