@@ -1,6 +1,6 @@
 ' Stand-in for the Cimera Loader Server, which is not part of this code.
 ' Usage: LoaderServer.exe ROOT_FOLDER [PORT]
-Module Program
+Public Module Program
 
     Sub Main(ByVal rstrArgs() As String)
         If rstrArgs.Length < 1 Then
