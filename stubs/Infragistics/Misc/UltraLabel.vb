@@ -9,6 +9,7 @@ Namespace Misc
 
         Private WithEvents mzAppearance As New Appearance
         Private mzPadding As Size
+        Private mblnAutoSize As Boolean
 
         Public Property Appearance As Appearance
             Get
@@ -17,6 +18,21 @@ Namespace Misc
             Set(value As Appearance)
                 mzAppearance = value
                 ApplyAppearance()
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Sizes the height only: the width is the label's own (or its dock's), and the text wraps
+        ''' within it. The WinForms label's own AutoSize, which would widen it to one line, stays
+        ''' off.
+        ''' </summary>
+        Public Shadows Property AutoSize As Boolean
+            Get
+                Return mblnAutoSize
+            End Get
+            Set(value As Boolean)
+                mblnAutoSize = value
+                PerformLayoutChange()
             End Set
         End Property
 
@@ -39,15 +55,21 @@ Namespace Misc
         End Sub
 
         Private Sub PerformLayoutChange()
-            If AutoSize Then Height = GetPreferredSize(New Size(Width, 0)).Height
-            Parent?.PerformLayout()
+            If mblnAutoSize Then Height = GetPreferredSize(New Size(Width, 0)).Height
             Invalidate()
+        End Sub
+
+        Protected Overrides Sub OnResize(e As EventArgs)
+            MyBase.OnResize(e)
+            PerformLayoutChange()
         End Sub
 
         Public Overrides Function GetPreferredSize(rzProposedSize As Size) As Size
             Dim lzImage As Size = ImageSpace()
-            Dim lintWrapWidth As Integer = rzProposedSize.Width - lzImage.Width - 2 * mzPadding.Width
-            Dim lzText As Size = TextRenderer.MeasureText(Text, Font, New Size(Math.Max(lintWrapWidth, 1), 0), TextFormatFlags.WordBreak)
+            ' Without a proposed width the text wraps within the label's own.
+            Dim lintWidth As Integer = If(rzProposedSize.Width > 0, rzProposedSize.Width, Width)
+            Dim lintWrapWidth As Integer = Math.Max(lintWidth - lzImage.Width - 2 * mzPadding.Width, 1)
+            Dim lzText As Size = TextRenderer.MeasureText(Text, Font, New Size(lintWrapWidth, 0), TextFormatFlags.WordBreak)
             Return New Size(lzImage.Width + lzText.Width + 2 * mzPadding.Width,
                             Math.Max(lzImage.Height, lzText.Height) + 2 * mzPadding.Height)
         End Function
