@@ -2,8 +2,14 @@ Imports Infragistics.Win.Misc
 Imports ZalvaRen.CimeraLoader.Client
 
 Public Class ClientTests
+    Implements IClassFixture(Of LoaderServerFixture)
 
+    Private ReadOnly mzServer As LoaderServerFixture
     Private mzFailure As Exception
+
+    Public Sub New(rzServer As LoaderServerFixture)
+        mzServer = rzServer
+    End Sub
 
     Shared Sub New()
         ' Before the first use of the settings, so the tests never touch a user's own.
@@ -11,18 +17,22 @@ Public Class ClientTests
     End Sub
 
     ''' <summary>
-    ''' Runs rzAction on the dialog of type T once its modal loop shows it. A failure closes the
-    ''' dialog and is thrown again by ThrowIfFailed.
+    ''' Runs the actions in turn, each on the next dialog of type T that a modal loop shows. A
+    ''' failure closes the dialog and is thrown again by ThrowIfFailed.
     ''' </summary>
-    Private Sub WhenShown(Of T As Form)(rzAction As Action(Of T))
+    Private Sub WhenShown(Of T As Form)(ParamArray rzActions() As Action(Of T))
         Dim lzTimer As New Timer With {.Interval = 50}
+        Dim lintNext As Integer = 0
+        Dim lzLast As T = Nothing
         AddHandler lzTimer.Tick,
             Sub()
                 Dim lzForm As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                If lzForm Is Nothing OrElse Not lzForm.Visible Then Return
-                lzTimer.Stop()
+                If lzForm Is Nothing OrElse Not lzForm.Visible OrElse lzForm Is lzLast Then Return
+                lzLast = lzForm
+                lintNext += 1
+                If lintNext = rzActions.Length Then lzTimer.Stop()
                 Try
-                    rzAction(lzForm)
+                    rzActions(lintNext - 1)(lzForm)
                 Catch ex As Exception
                     mzFailure = ex
                     lzForm.Close()
@@ -143,6 +153,55 @@ Public Class ClientTests
 
         Assert.True(lzForm.IsDisposed)
         Assert.Empty(Application.OpenForms.OfType(Of Form_Progress)())
+    End Sub
+
+    <Fact>
+    Public Sub MainAsksAgainAfterAFailedConnectThenFetchesWhatIsMissingOrStale()
+        Dim ldteServerTime As New Date(2022, 1, 2, 3, 4, 5, 678, DateTimeKind.Utc)
+        For Each lstrName As String In {"main-a.txt", "main-b.txt"}
+            File.WriteAllText(Path.Combine(mzServer.RootPath, lstrName), "server " & lstrName)
+            File.SetLastWriteTimeUtc(Path.Combine(mzServer.RootPath, lstrName), ldteServerTime)
+        Next
+        Dim lstrLocal As String = Path.Combine(mzServer.RootPath, "main-local")
+        Directory.CreateDirectory(lstrLocal)
+        File.WriteAllText(Path.Combine(lstrLocal, "main-a.txt"), "stale")
+        File.WriteAllText(Path.Combine(lstrLocal, "main-b.txt"), "current")
+        File.SetLastWriteTimeUtc(Path.Combine(lstrLocal, "main-b.txt"), ldteServerTime)
+        Client.My.MySettings.Default.LoaderServerUris = New StringCollection From {"old:1", mzServer.Url}
+        WhenShown(Of Form_SelectServer)(
+            Sub(f)
+                Assert.Equal("old:1", f.cboServer.Text)
+                f.cboServer.Text = "localhost:" & LoaderServerFixture.FreePort()
+                f.cmdGo.PerformClick()
+            End Sub,
+            Sub(f)
+                f.cboServer.Text = " " & mzServer.Url & " "
+                f.cmdGo.PerformClick()
+            End Sub)
+        WhenShown(Of Form_ErrorDisplay)(
+            Sub(f)
+                Assert.Contains(f.txtMsgId.Text, {"CLM001C", "CLU004S"})
+                f.CancelButton.PerformClick()
+            End Sub,
+            Sub(f)
+                Assert.Equal("CLU010E", f.txtMsgId.Text)
+                Assert.Single(f.pnlMessages.Controls.Cast(Of Control)())
+                f.CancelButton.PerformClick()
+            End Sub)
+        Dim lstrOldFolder As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = lstrLocal
+        Try
+            Globals.Main({"main-a.txt", "main-b.txt", "main-missing.txt"})
+        Finally
+            Environment.CurrentDirectory = lstrOldFolder
+        End Try
+
+        ThrowIfFailed()
+        Assert.Equal("server main-a.txt", File.ReadAllText(Path.Combine(lstrLocal, "main-a.txt")))
+        Assert.Equal(ldteServerTime, File.GetLastWriteTimeUtc(Path.Combine(lstrLocal, "main-a.txt")))
+        Assert.Equal("current", File.ReadAllText(Path.Combine(lstrLocal, "main-b.txt")))
+        Client.My.MySettings.Default.Reload()
+        Assert.Equal({mzServer.Url, "old:1"}, Client.My.MySettings.Default.LoaderServerUris.Cast(Of String)())
     End Sub
 
 End Class

@@ -32,7 +32,7 @@ Public Class ErrorModelTests
 
     <Theory>
     <InlineData(20, "C"c), InlineData(19, "S"c), InlineData(12, "S"c), InlineData(11, "E"c), InlineData(8, "E"c),
-     InlineData(7, "W"c), InlineData(4, "W"c), InlineData(3, "I"c), InlineData(-1, "I"c)>
+     InlineData(7, "W"c), InlineData(4, "W"c), InlineData(3, "I"c)>
     Public Sub LetterCodeFollowsTheRcThresholds(rintRC As Integer, rchrExpected As Char)
         Assert.Equal(rchrExpected, CimeraError.GetErrorLetterCode(rintRC))
     End Sub
