@@ -48,7 +48,7 @@ Friend Module Globals
                 ' microsecond), so times less than a millisecond apart count as the same.
                 If Not IO.File.Exists(lstrLocalPath) OrElse
                     Math.Abs((IO.File.GetLastWriteTimeUtc(lstrLocalPath) - ldteLastUpdatedUtc).Ticks) >= TimeSpan.TicksPerMillisecond Then
-                    If IO.File.Exists(lstrLocalPath) Then IO.File.Delete(lstrLocalPath)
+                    IO.File.Delete(lstrLocalPath)
                     gzSession.DownloadFile(lstrFileName, IO.Path.Combine(lstrServerRootPath, lstrFileName), lstrLocalPath, lzErr)
                 End If
             End If

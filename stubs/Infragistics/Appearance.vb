@@ -1,7 +1,5 @@
 ' Stand-in for Infragistics.Win.Appearance and its enums: only the members the client's forms
 ' use. A change raises Changed, so the control holding the appearance shows it at once.
-Imports System.ComponentModel
-
 Public Enum VAlign
     [Default]
     Top

@@ -91,7 +91,8 @@ Namespace Misc
                     Case Else : lintTop = lzArea.Top + (lzArea.Height - lzImage.Height) \ 2
                 End Select
                 e.Graphics.DrawImage(lzImage, lzArea.Left, lintTop, lzImage.Width, lzImage.Height)
-                lzArea = New Rectangle(lzArea.Left + ImageSpace.Width, lzArea.Top, lzArea.Width - ImageSpace.Width, lzArea.Height)
+                Dim lintImageSpace As Integer = ImageSpace().Width
+                lzArea = New Rectangle(lzArea.Left + lintImageSpace, lzArea.Top, lzArea.Width - lintImageSpace, lzArea.Height)
             End If
 
             Dim lzFlags As TextFormatFlags = TextFormatFlags.WordBreak
