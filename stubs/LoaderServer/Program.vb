@@ -31,6 +31,9 @@ Public Module Program
         Dim lzHost As New ServiceHost(New LoaderServerService(rstrRootPath))
         lzHost.AddServiceEndpoint(GetType(ILoaderServer), lzBinding, New Uri(lzBaseUri, gcstrLoaderServerServiceName)).ListenUri = lzListenUri
         lzHost.AddServiceEndpoint(GetType(IDownloadFiles), lzBinding, New Uri(lzBaseUri, gcstrLoaderFileDownloadServerServiceName)).ListenUri = lzListenUri
+        ' One session at a time: Mono's listener can lose a connection accepted while the previous
+        ' session is still closing, and the client waits for it forever.
+        lzHost.Description.Behaviors.Add(New Description.ServiceThrottlingBehavior With {.MaxConcurrentSessions = 1})
         lzHost.Open()
         Return lzHost
     End Function
