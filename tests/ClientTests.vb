@@ -180,7 +180,7 @@ Public Class ClientTests
             End Sub)
         WhenShown(Of Form_ErrorDisplay)(
             Sub(f)
-                Assert.Contains(f.txtMsgId.Text, {"CLM001C", "CLU004S"})
+                Assert.Contains(f.txtMsgId.Text, {"CLU001C", "CLU004S"})
                 f.CancelButton.PerformClick()
             End Sub,
             Sub(f)

@@ -58,6 +58,12 @@ Public Class LoaderSessionTests
         Assert.True(lzSession.IsConnected())
         Assert.Empty(lzErr.Errors)
         Assert.Equal(mzServer.Url, lzSession.GetLoaderServerUrl())
+
+        ' Nothing listens here: the failure is returned, not thrown (CLU004 on .NET, CLU001 on Mono).
+        Dim lzErrNoServer As New ErrorInfo
+        Assert.NotEqual(0, lzSession.Connect("localhost:" & LoaderServerFixture.FreePort(), lzErrNoServer))
+        Assert.False(lzSession.IsConnected())
+        Assert.Equal(lzErrNoServer.RC, lzErrNoServer.Errors.Single().RC)
     End Sub
 
     <Fact>
@@ -99,6 +105,7 @@ Public Class LoaderSessionTests
         File.SetLastWriteTimeUtc(lstrServerFile, New Date(2020, 5, 6, 7, 8, 9, 123, DateTimeKind.Utc))
         File.SetAttributes(lstrServerFile, FileAttributes.ReadOnly)
         Dim lstrLocalFile As String = Path.Combine(mzServer.RootPath, "local-big.bin")
+        File.WriteAllText(lstrLocalFile, "an older local copy")
         Dim lzSession As LoaderSession = mzServer.Connected()
         Dim lzProgress As New List(Of Tuple(Of String, Integer))
         AddHandler lzSession.FileTransferProgress, Sub(m, p) lzProgress.Add(Tuple.Create(m, p))

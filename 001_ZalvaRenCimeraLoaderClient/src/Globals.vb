@@ -20,11 +20,7 @@ Friend Module Globals
             If Form_SelectServer.DisplayModal(lstrUrl) <> DialogResult.OK Then Return
             lstrUrl = lstrUrl.Trim()
             lzErr = New Common.ErrorInfo
-            Try
-                gzSession.Connect(lstrUrl, lzErr)
-            Catch ex As Exception
-                lzErr.AddError(Common.CimeraError.CLM001(ex))
-            End Try
+            gzSession.Connect(lstrUrl, lzErr)
             If gzSession.IsConnected() Then Exit Do
             Form_ErrorDisplay.Display(lzErr)
         Loop
@@ -48,7 +44,6 @@ Friend Module Globals
                 ' microsecond), so times less than a millisecond apart count as the same.
                 If Not IO.File.Exists(lstrLocalPath) OrElse
                     Math.Abs((IO.File.GetLastWriteTimeUtc(lstrLocalPath) - ldteLastUpdatedUtc).Ticks) >= TimeSpan.TicksPerMillisecond Then
-                    IO.File.Delete(lstrLocalPath)
                     gzSession.DownloadFile(lstrFileName, IO.Path.Combine(lstrServerRootPath, lstrFileName), lstrLocalPath, lzErr)
                 End If
             End If

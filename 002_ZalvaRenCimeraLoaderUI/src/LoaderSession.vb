@@ -25,44 +25,50 @@ Partial Public Class LoaderSession
 
         LoaderServerUrl = rstrLoaderServerUrl
 
-        Dim lintRC As Integer
-
-        Dim lsrv As ILoaderServer = Nothing
-
-        lintRC = GetLoaderServer(lsrv, rzErr)
-        ' Codes up to 4 (warning level) are let through; anything higher is returned unchanged.
-        If lintRC > 4 Then Return lintRC
-
         Try
-            lsrv.Test()
+            Dim lintRC As Integer
 
-            CloseProxy(lsrv)
-        Catch ex As SecurityNegotiationException
-            ' A failed security negotiation is dropped here, so Connect still marks the session
-            ' connected.
-            AbortProxy(lsrv)
-        Catch ex As Exception
-            AbortProxy(lsrv)
-            'If server process is not running on inet machine;
-            '   "Connecting to the Cimera Loader Server address"
-            '   net.9000:  System.Net.Security.NegotiateStream.AuthenticateAsClient has aborted
-            If ex.StackTrace.Contains("System.Net.Security.NegotiateStream.AuthenticateAsClient") Then
-                'Disregard
-            Else
-                ' A result of 0 means no CLU code applies, so the exception is rethrown to the
-                ' caller. Connect has no outer handler.
-                lintRC = ProcessCommonServerCallExceptions(lsrv, ex, rzErr)
-                If lintRC > 0 Then
-                    Return rzErr.RC
+            Dim lsrv As ILoaderServer = Nothing
+
+            lintRC = GetLoaderServer(lsrv, rzErr)
+            ' Codes up to 4 (warning level) are let through; anything higher is returned unchanged.
+            If lintRC > 4 Then Return lintRC
+
+            Try
+                lsrv.Test()
+
+                CloseProxy(lsrv)
+            Catch ex As SecurityNegotiationException
+                ' A failed security negotiation fails the Connect: CLU006 when the credentials were
+                ' rejected, else CLU001 from the outer Catch.
+                AbortProxy(lsrv)
+                If ProcessCommonServerCallExceptions(lsrv, ex, rzErr) > 0 Then Return rzErr.RC
+                Throw ex
+            Catch ex As Exception
+                AbortProxy(lsrv)
+                'If server process is not running on inet machine;
+                '   "Connecting to the Cimera Loader Server address"
+                '   net.9000:  System.Net.Security.NegotiateStream.AuthenticateAsClient has aborted
+                If ex.StackTrace.Contains("System.Net.Security.NegotiateStream.AuthenticateAsClient") Then
+                    'Disregard
                 Else
-                    Throw ex
+                    ' A result of 0 means no CLU code applies, so the rethrown exception reaches the
+                    ' outer Catch and becomes CLU001.
+                    lintRC = ProcessCommonServerCallExceptions(lsrv, ex, rzErr)
+                    If lintRC > 0 Then
+                        Return rzErr.RC
+                    Else
+                        Throw ex
+                    End If
                 End If
-            End If
+            End Try
+
+            mblnConnected = True
+
+            Return 0
+        Catch ex As Exception
+            Return rzErr.AddError(CimeraLoaderUiError.CLU001(ex))
         End Try
-
-        mblnConnected = True
-
-        Return 0
 
     End Function
 
@@ -152,6 +158,7 @@ Partial Public Class LoaderSession
                 lrzFileToDownload = lsrv.DownloadFile(New DownloadRequest(rstrServerFilePath))
                 CloseProxy(lsrv)
             Catch ex As ServiceModel.FaultException(Of FileNotFoundException)
+                AbortProxy(lsrv)
                 Return rzErr.AddError(CimeraLoaderUiError.CLU008(rstrFileDisplayName, rstrServerFilePath))
             Catch ex As Exception
                 AbortProxy(lsrv)
@@ -167,8 +174,8 @@ Partial Public Class LoaderSession
                 Try
                     NotifyFileTransferStart("Fetching: " & rstrFileDisplayName)
 
-                    ' CreateNew makes the open fail if a file already exists at rstrLocalFilePath.
-                    Using lrzFile As FileStream = New FileStream(rstrLocalFilePath, FileMode.CreateNew, FileAccess.Write)
+                    ' Create replaces a file that already exists at rstrLocalFilePath.
+                    Using lrzFile As FileStream = New FileStream(rstrLocalFilePath, FileMode.Create, FileAccess.Write)
 
                         Dim lintBufferSize As Integer = 4096
                         Dim lrzBuf(lintBufferSize - 1) As Byte
