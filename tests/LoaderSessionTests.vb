@@ -122,6 +122,11 @@ Public Class LoaderSessionTests
         Dim lzPercents As List(Of Integer) = lzProgress.Skip(1).Take(lzProgress.Count - 2).Select(Function(t) t.Item2).ToList()
         Assert.Equal(100, lzPercents.Last())
         Assert.Equal(lzPercents.OrderBy(Function(p) p), lzPercents)
+
+        ' The send timeout comes from the test assembly's App.config.
+        Dim lzClient As IDownloadFiles = Nothing
+        FileDownloadServerClient.GetClient(lzClient, "net.tcp://" & mzServer.Url & "/CimeraLoaderServerStream", False, Nothing, lzErr)
+        Assert.Equal(TimeSpan.FromSeconds(42), CType(lzClient, FileDownloadServerClient).Endpoint.Binding.SendTimeout)
     End Sub
 
     <Fact>

@@ -29,6 +29,9 @@ Public Class FileDownloadServerClient
             Dim binding As NetTcpBinding
             binding = New NetTcpBinding
 
+            ''configure the binding without web.config file
+            binding.SendTimeout = TimeSpan.FromMinutes(5)
+
             Dim strFileDownloadServer_TimeoutSeconds As String
             strFileDownloadServer_TimeoutSeconds = ConfigurationManager.AppSettings("FileDownloadServer_TimeoutSeconds")
 
@@ -40,9 +43,6 @@ Public Class FileDownloadServerClient
             binding.TransferMode = TransferMode.StreamedResponse
             binding.MaxReceivedMessageSize = 2147483647
             binding.ReaderQuotas.MaxStringContentLength = 2147483647
-
-            ''configure the binding without web.config file
-            binding.SendTimeout = TimeSpan.FromMinutes(5)
 
             Dim endpoint As New System.ServiceModel.EndpointAddress(rstrServerUri)
 
