@@ -14,6 +14,7 @@ Public Class Form_SelectServer
         If DisplayModal = System.Windows.Forms.DialogResult.OK Then
             rstrSelectedUrl = mzForm.cboServer.Text
         End If
+        mzForm.Dispose()
     End Function
 
     Private Sub Initialise(ByVal rstrSelectedUrl As String)
