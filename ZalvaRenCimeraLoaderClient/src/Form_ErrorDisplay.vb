@@ -3,7 +3,6 @@ Imports ZalvaRen.CimeraLoader.Common
 Imports ZalvaRen.Utilities
 Imports Infragistics.Win.Misc
 
-Imports ZalvaRen.CimeraLoader.Client.UI
 Imports System.Text
 Imports System.ComponentModel
 
@@ -190,9 +189,7 @@ Public Class Form_ErrorDisplay
                 mSelectedMessage.Appearance.BackColor = Color.FromKnownColor(KnownColor.Highlight)
             End If
 
-            Dim tmpErr As CimeraError = mSelectedMessage.Tag
-
-            PopulateDiagInfoWithError(tmpErr)
+            PopulateDiagInfoWithError(mSelectedMessage.Tag)
         End If
     End Sub
 
@@ -236,12 +233,7 @@ Public Class Form_ErrorDisplay
     End Sub
 
     Private Function GetSystemInfo() As String
-
-        Dim tmpStr As String
-
-        tmpStr = ""
-
-        Return tmpStr
+        Return ""
     End Function
 
     Private Sub Form_ErrorDisplay_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged

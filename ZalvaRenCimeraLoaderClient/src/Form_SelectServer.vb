@@ -8,13 +8,13 @@ Public Class Form_SelectServer
     ''' unchanged.
     ''' </summary>
     Public Shared Function DisplayModal(ByRef rstrSelectedUrl As String) As System.Windows.Forms.DialogResult
-        Dim mzForm As New Form_SelectServer()
-        mzForm.Initialise(rstrSelectedUrl)
-        DisplayModal = mzForm.ShowDialog()
+        Dim lzForm As New Form_SelectServer()
+        lzForm.Initialise(rstrSelectedUrl)
+        DisplayModal = lzForm.ShowDialog()
         If DisplayModal = System.Windows.Forms.DialogResult.OK Then
-            rstrSelectedUrl = mzForm.cboServer.Text
+            rstrSelectedUrl = lzForm.cboServer.Text
         End If
-        mzForm.Dispose()
+        lzForm.Dispose()
     End Function
 
     Private Sub Initialise(ByVal rstrSelectedUrl As String)

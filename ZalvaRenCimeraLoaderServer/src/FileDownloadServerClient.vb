@@ -22,7 +22,7 @@ Public Class FileDownloadServerClient
         Return Channel.DownloadFile(rzDownloadRequest)
     End Function
 
-    Public Shared Function [GetClient](ByRef rzFileDownloadServer As ZalvaRen.CimeraLoader.Server.IDownloadFiles, ByVal rstrServerUri As String, rblnUseWindowsAuthentication As Boolean, rzWindowsCredentials As System.Net.NetworkCredential, ByRef rzErr As ErrorInfo) As Integer
+    Public Shared Function GetClient(ByRef rzFileDownloadServer As ZalvaRen.CimeraLoader.Server.IDownloadFiles, ByVal rstrServerUri As String, rblnUseWindowsAuthentication As Boolean, rzWindowsCredentials As System.Net.NetworkCredential, ByRef rzErr As ErrorInfo) As Integer
 
         Try
 
