@@ -89,7 +89,7 @@ Partial Public Class LoaderSession
         Try
 
             ' NotBusy is raised in the Finally, so every Busy is matched, including the early
-            ' return at 205.
+            ' return when no proxy can be made.
             RaiseEvent Busy()
 
             Dim lintRC As Integer
