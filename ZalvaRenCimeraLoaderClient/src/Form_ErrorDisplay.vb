@@ -78,9 +78,9 @@ Public Class Form_ErrorDisplay
             ' Icon by return code: 8 or more is an error, 4 to 7 a warning, anything lower
             ' information. For example, RC 6 shows the warning icon.
             Select Case objErr.RC
-                Case Is >= 8
+                Case Is >= CimeraError.SeverityLevel.Error
                     objPnl.Appearance.Image = My.Resources._Error
-                Case Is >= 4
+                Case Is >= CimeraError.SeverityLevel.Warning
                     objPnl.Appearance.Image = My.Resources.Warning
                 Case Else
                     objPnl.Appearance.Image = My.Resources.Information
@@ -226,7 +226,7 @@ Public Class Form_ErrorDisplay
             txtIssuer.Text = rzCimeraError.ClassName & "::" & rzCimeraError.MethodName
 
             ' System information is added only to the diagnostics of messages with RC above 1.
-            If rzCimeraError.RC > 1 Then
+            If rzCimeraError.RC > CimeraError.SeverityLevel.Note Then
                 txtErrorDiag.Text += vbCrLf & vbCrLf & mstrSystemInfo
             End If
         End If

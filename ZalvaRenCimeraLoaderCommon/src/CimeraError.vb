@@ -154,16 +154,16 @@ Public Class CimeraError
     ''' </summary>
     Public Shared Function GetErrorLetterCode(rintRC As Integer) As Char
         Select Case rintRC
-            Case Is >= 20 : Return "C"c
-            Case Is >= 12 : Return "S"c
-            Case Is >= 8 : Return "E"c
-            Case Is >= 4 : Return "W"c
+            Case Is >= SeverityLevel.Critical : Return "C"c
+            Case Is >= SeverityLevel.Major : Return "S"c
+            Case Is >= SeverityLevel.Error : Return "E"c
+            Case Is >= SeverityLevel.Warning : Return "W"c
             Case Else : Return "I"c
         End Select
     End Function
 
     Public Shared Function CLM001(rzEx As Exception) As CimeraError
-        ' RC 20 maps to C in GetErrorLetterCode, matching the C ending the message ID.
-        Return New CimeraError("CLM001C", "Unhandled exception occurred", "Exception: " + rzEx.ToString(), 20, 0)
+        ' Critical maps to C in GetErrorLetterCode, matching the C ending the message ID.
+        Return New CimeraError("CLM001C", "Unhandled exception occurred", "Exception: " + rzEx.ToString(), SeverityLevel.Critical, 0)
     End Function
 End Class

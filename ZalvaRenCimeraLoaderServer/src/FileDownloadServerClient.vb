@@ -41,8 +41,8 @@ Public Class FileDownloadServerClient
             End If
 
             binding.TransferMode = TransferMode.StreamedResponse
-            binding.MaxReceivedMessageSize = 2147483647
-            binding.ReaderQuotas.MaxStringContentLength = 2147483647
+            binding.MaxReceivedMessageSize = Int32.MaxValue
+            binding.ReaderQuotas.MaxStringContentLength = Int32.MaxValue
 
             Dim endpoint As New System.ServiceModel.EndpointAddress(rstrServerUri)
 

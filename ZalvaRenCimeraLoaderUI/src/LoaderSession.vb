@@ -32,7 +32,7 @@ Partial Public Class LoaderSession
 
             lintRC = GetLoaderServer(lsrv, rzErr)
             ' Codes up to 4 (warning level) are let through; anything higher is returned unchanged.
-            If lintRC > 4 Then Return lintRC
+            If lintRC > CimeraError.SeverityLevel.Warning Then Return lintRC
 
             Try
                 lsrv.Test()
@@ -97,7 +97,7 @@ Partial Public Class LoaderSession
             Dim lsrv As ILoaderServer = Nothing
 
             lintRC = GetLoaderServer(lsrv, rzErr)
-            If lintRC > 4 Then Return lintRC
+            If lintRC > CimeraError.SeverityLevel.Warning Then Return lintRC
 
             Try
                 Dim lstrSvrError As String = ""
@@ -150,7 +150,7 @@ Partial Public Class LoaderSession
             Dim lsrv As IDownloadFiles = Nothing
 
             lintRC = GetFileDownloadServer(lsrv, rzErr)
-            If lintRC > 4 Then Return lintRC
+            If lintRC > CimeraError.SeverityLevel.Warning Then Return lintRC
 
             Dim lrzFileToDownload As RemoteFile = Nothing
 
